@@ -239,7 +239,7 @@ Public Class Form1
 
     Sub cambia_colore_P(ByVal sender As Object)
         Dim selezionato As String
-        selezionato = sender.text
+        selezionato = Mid(sender.Name, 5)
         But_L.BackColor = Color.White
         But_R.BackColor = Color.White
         But_UP.BackColor = Color.White
