@@ -31,6 +31,8 @@ Public Class Form1
     Public Nuovo_Record As Boolean
     Public Scambio_ok As Boolean
     Public Scambio_ok_Back As Boolean
+    Public Punteggio_Back As Integer
+    Public Mossa_In_Corso As Boolean
 
     Public Obiettivi_Punteggio() As Integer = New Integer(2) {2048, 4096, 8192}  '- Target  al raggiungimento dei quali di solito il gioco termina -'
     Dim Suono1 As Object = New System.Media.SoundPlayer("C:\Windows\Media\chord.wav")
@@ -117,10 +119,15 @@ Public Class Form1
     End Sub
 
     Private Sub But_UP_Click(sender As Object, e As EventArgs) Handles But_UP.Click
-        ' Keeps the board and the Scambio_ok flag from before the move, giving a single level of
-        ' undo.
+        ' A key or click that comes through Application.DoEvents while a move runs is dropped, so
+        ' it cannot move the tiles in the middle of a sweep.
+        If Mossa_In_Corso Then Exit Sub
+        Mossa_In_Corso = True
+        ' Keeps the board, the score and the Scambio_ok flag from before the move, giving a single
+        ' level of undo.
         Copia_Matrice2048(Matrice4x4, Matrice_Back1)  '''' salva la matrice prima della mossa
         Scambio_ok_Back = Scambio_ok
+        Punteggio_Back = Punteggio
         Application.DoEvents()
 
         Elabora_Matrice4x4_UP(Matrice4x4)
@@ -137,13 +144,17 @@ Public Class Form1
         End If
 
         cambia_colore_P(sender)
+        Mossa_In_Corso = False
 
     End Sub
 
     Private Sub But_Down_Click(sender As Object, e As EventArgs) Handles But_Down.Click
 
+        If Mossa_In_Corso Then Exit Sub
+        Mossa_In_Corso = True
         Copia_Matrice2048(Matrice4x4, Matrice_Back1)
         Scambio_ok_Back = Scambio_ok
+        Punteggio_Back = Punteggio
         Application.DoEvents()
 
         Elabora_Matrice4x4_Down(Matrice4x4)
@@ -157,12 +168,16 @@ Public Class Form1
         End If
 
         cambia_colore_P(sender)
+        Mossa_In_Corso = False
 
     End Sub
 
     Private Sub But_R_Click(sender As Object, e As EventArgs) Handles But_R.Click
+        If Mossa_In_Corso Then Exit Sub
+        Mossa_In_Corso = True
         Copia_Matrice2048(Matrice4x4, Matrice_Back1)   '' salva la matrice prima della mossa
         Scambio_ok_Back = Scambio_ok
+        Punteggio_Back = Punteggio
         Application.DoEvents()
 
         Elabora_Matrice4x4_Right(Matrice4x4)  '' chiamata a subroutine principale
@@ -176,11 +191,15 @@ Public Class Form1
         End If
 
         cambia_colore_P(sender)
+        Mossa_In_Corso = False
     End Sub
 
     Private Sub But_L_Click(sender As Object, e As EventArgs) Handles But_L.Click
+        If Mossa_In_Corso Then Exit Sub
+        Mossa_In_Corso = True
         Copia_Matrice2048(Matrice4x4, Matrice_Back1)   '' salva la matrice prima della mossa
         Scambio_ok_Back = Scambio_ok
+        Punteggio_Back = Punteggio
         Application.DoEvents()
 
         Elabora_Matrice4x4_Left(Matrice4x4)
@@ -196,13 +215,15 @@ Public Class Form1
         End If
 
         cambia_colore_P(sender)
+        Mossa_In_Corso = False
 
     End Sub
 
     Private Sub Back1PassoToolStrip_Click(sender As Object, e As EventArgs) Handles Back1PassoToolStrip.Click
-        ' Only the board and Scambio_ok are restored. Punteggio and Max_Potenza_Raggiunta keep
-        ' their values, and a second undo restores the same saved board again.
+        ' Only the board, Punteggio and Scambio_ok are restored. Max_Potenza_Raggiunta keeps its
+        ' value, and a second undo restores the same saved board again.
         Copia_Matrice2048(Matrice_Back1, Matrice4x4)   '' ripristina la matrice prima della mossa
+        Punteggio = Punteggio_Back
         Application.DoEvents()
         Visualizza_Immagine_Celle2048(Matrice4x4)
         Scambio_ok = Scambio_ok_Back
@@ -785,6 +806,9 @@ Public Class Form1
         Inizializza_Matrice2048(Matrice4x4)
         Random_Matrice4x4_2048(Matrice4x4)
         Visualizza_Immagine_Celle2048(Matrice4x4)
+        ' Seeds the undo copy, as at load, so undo before the first move keeps the new game.
+        Copia_Matrice2048(Matrice4x4, Matrice_Back1)
+        Punteggio_Back = Punteggio
         ' Visualizza_Immagine_Celle2048 just cleared this. Setting it back to True lets an undo
         ' taken before the first move count as a board change.
         Scambio_ok = True

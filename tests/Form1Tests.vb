@@ -105,6 +105,30 @@ Public Class Form1Tests
     End Sub
 
     <Fact>
+    Public Sub Mossa_UnTastoDuranteLUnioneNonEntraNellaMossa()
+        Gioca(Sub(f)
+                  Dim prima() = {2, 2, 1, 1, 1, 1, 1, 1, 1, 1, 1, 1, 1, 1, 1, 1}
+                  Imposta(f, prima)
+                  ' Presses Right at the first DoEvents after the merge of the Left move.
+                  Dim t As New Timer With {.Interval = 1}
+                  AddHandler t.Tick, Sub()
+                                         If f.Punteggio = 0 Then Return
+                                         t.Stop()
+                                         Premi(f, Keys.Right)
+                                     End Sub
+                  t.Start()
+                  Premi(f, Keys.Left)
+                  t.Dispose()
+                  Assert.Equal(4, f.Matrice4x4(1, 1))
+                  Assert.Equal(2, Tessere(f))
+                  Assert.Equal(1, f.mosse)
+                  For i = 0 To 15
+                      Assert.Equal(prima(i), f.Matrice_Back1(i \ 4 + 1, i Mod 4 + 1))
+                  Next
+              End Sub)
+    End Sub
+
+    <Fact>
     Public Sub MossaSenzaCambi_NonAggiungeTessere()
         Gioca(Sub(f)
                   Imposta(f, 2, 1, 1, 1, 1, 1, 1, 1, 1, 1, 1, 1, 1, 1, 1, 1)
@@ -142,6 +166,7 @@ Public Class Form1Tests
                       Assert.Equal(prima(i), f.Matrice4x4(i \ 4 + 1, i Mod 4 + 1))
                   Next
                   Assert.Equal(0, f.mosse)
+                  Assert.Equal(0, f.Punteggio)
               End Sub)
     End Sub
 
