@@ -13,7 +13,7 @@ Public Class Form1
     Public Tempo As DateTime
     Public Partenza As DateTime = DateTime.Now
     Public AutoOn As Boolean = False
-    Public Mat4x4Pict_2040(-1) As PictureBox  ' indici da 0 a 16 '  Matrice 4x4
+    Public Mat4x4Pict_2048(-1) As PictureBox  ' indici da 0 a 16 '  Matrice 4x4
     ''' <summary>
     ''' Cells hold 1 for empty and 2, 4, 8 and so on for tiles. Only indices 1 to 4 are used. Row 0
     ''' and column 0 of this 5x5 array stay unused.
@@ -77,7 +77,7 @@ Public Class Form1
         Dim Left As Integer
         Panel1.Controls.Clear()
         ' Gives indices 0 to 16. Index 0 is never filled, and cells go in 1 to 16 row by row.
-        ReDim Mat4x4Pict_2040(16)
+        ReDim Mat4x4Pict_2048(16)
         Top_Riga = 12    ''-
 
         Left = 0
@@ -88,21 +88,21 @@ Public Class Form1
             Top_Riga = 13  'righe
             For n_Colonna = 1 To 4  'Colonne
                 Left = Left + 1
-                Mat4x4Pict_2040(Left) = New PictureBox
-                Mat4x4Pict_2040(Left).AutoSize = False
-                Mat4x4Pict_2040(Left).Font = New System.Drawing.Font("Arial", 12, FontStyle.Bold)
+                Mat4x4Pict_2048(Left) = New PictureBox
+                Mat4x4Pict_2048(Left).AutoSize = False
+                Mat4x4Pict_2048(Left).Font = New System.Drawing.Font("Arial", 12, FontStyle.Bold)
                 ' Cells are 84 px square with a 2 px gap. Columns start at x = 13, 99, 185, 271
                 ' and rows at y = 12, 98, 184, 270, which fits the 369x367 Panel1.
-                Mat4x4Pict_2040(Left).Size = New Size(Top, Top)
+                Mat4x4Pict_2048(Left).Size = New Size(Top, Top)
                 ' Top_Riga is the x coordinate and Left_celle is the y coordinate.
-                Mat4x4Pict_2040(Left).Location = New Point(Top_Riga, Left_celle)
-                Mat4x4Pict_2040(Left).BackColor = System.Drawing.Color.Bisque
-                Mat4x4Pict_2040(Left).ForeColor = System.Drawing.Color.Maroon
-                Mat4x4Pict_2040(Left).Name = "Cella_" & n_riga.ToString & "-" & n_Colonna.ToString
-                Mat4x4Pict_2040(Left).Text = n_Colonna.ToString
-                Mat4x4Pict_2040(Left).Tag = n_riga.ToString & "-" & n_Colonna.ToString
-                Mat4x4Pict_2040(Left).BackgroundImageLayout = ImageLayout.Center
-                Panel1.Controls.Add(Mat4x4Pict_2040(Left))
+                Mat4x4Pict_2048(Left).Location = New Point(Top_Riga, Left_celle)
+                Mat4x4Pict_2048(Left).BackColor = System.Drawing.Color.Bisque
+                Mat4x4Pict_2048(Left).ForeColor = System.Drawing.Color.Maroon
+                Mat4x4Pict_2048(Left).Name = "Cella_" & n_riga.ToString & "-" & n_Colonna.ToString
+                Mat4x4Pict_2048(Left).Text = n_Colonna.ToString
+                Mat4x4Pict_2048(Left).Tag = n_riga.ToString & "-" & n_Colonna.ToString
+                Mat4x4Pict_2048(Left).BackgroundImageLayout = ImageLayout.Center
+                Panel1.Controls.Add(Mat4x4Pict_2048(Left))
                 If Left Mod 3 = 0 Then
                     Top_Riga = Top_Riga + (Top + 2)
                 Else
@@ -668,18 +668,18 @@ Public Class Form1
         Dim numero_cella As Integer
         Dim riga As Integer = 1
         Dim colonna As Integer
-        Dim cella_corr, cella_2040 As String
+        Dim cella_corr, cella_2048 As String
 
 
         ' Each PictureBox, 1 to 16, is matched to its matrix cell through its "row-column" Tag set
         ' in CreaSchema4X4Classic2048.
         Do
             cella_corr = ""
-            cella_corr = Mat4x4Pict_2040(riga).Tag
+            cella_corr = Mat4x4Pict_2048(riga).Tag
             For i = 1 To 4
                 For k = 1 To 4
-                    cella_2040 = i & "-" & k
-                    If cella_2040 = cella_corr Then
+                    cella_2048 = i & "-" & k
+                    If cella_2048 = cella_corr Then
                         numero_cella = Matr2048(i, k)
 
                         ' The image index is log2(value) - 1, so 2 maps to 0 and 2048 maps to 10.
@@ -687,33 +687,33 @@ Public Class Form1
                         Select Case numero_cella
                             Case Is = 1
 
-                                Mat4x4Pict_2040(riga).Image = Nothing
+                                Mat4x4Pict_2048(riga).Image = Nothing
                             Case Is = 2
-                                Mat4x4Pict_2040(riga).Image = ImageList1.Images.Item(0)
+                                Mat4x4Pict_2048(riga).Image = ImageList1.Images.Item(0)
                             Case Is = 4
-                                Mat4x4Pict_2040(riga).Image = ImageList1.Images.Item(1)
+                                Mat4x4Pict_2048(riga).Image = ImageList1.Images.Item(1)
                             Case Is = 8
-                                Mat4x4Pict_2040(riga).Image = ImageList1.Images.Item(2)
+                                Mat4x4Pict_2048(riga).Image = ImageList1.Images.Item(2)
                             Case Is = 16
-                                Mat4x4Pict_2040(riga).Image = ImageList1.Images.Item(3)
+                                Mat4x4Pict_2048(riga).Image = ImageList1.Images.Item(3)
                             Case Is = 32
-                                Mat4x4Pict_2040(riga).Image = ImageList1.Images.Item(4)
+                                Mat4x4Pict_2048(riga).Image = ImageList1.Images.Item(4)
                             Case Is = 64
-                                Mat4x4Pict_2040(riga).Image = ImageList1.Images.Item(5)
+                                Mat4x4Pict_2048(riga).Image = ImageList1.Images.Item(5)
                             Case Is = 128
-                                Mat4x4Pict_2040(riga).Image = ImageList1.Images.Item(6)
+                                Mat4x4Pict_2048(riga).Image = ImageList1.Images.Item(6)
                             Case Is = 256
-                                Mat4x4Pict_2040(riga).Image = ImageList1.Images.Item(7)
+                                Mat4x4Pict_2048(riga).Image = ImageList1.Images.Item(7)
                             Case Is = 512
-                                Mat4x4Pict_2040(riga).Image = ImageList1.Images.Item(8)
+                                Mat4x4Pict_2048(riga).Image = ImageList1.Images.Item(8)
                             Case Is = 1024
-                                Mat4x4Pict_2040(riga).Image = ImageList1.Images.Item(9)
+                                Mat4x4Pict_2048(riga).Image = ImageList1.Images.Item(9)
                             Case Is = 2048
-                                Mat4x4Pict_2040(riga).Image = ImageList1.Images.Item(10)
+                                Mat4x4Pict_2048(riga).Image = ImageList1.Images.Item(10)
                             Case Is = 4096
-                                Mat4x4Pict_2040(riga).Image = ImageList1.Images.Item(11)
+                                Mat4x4Pict_2048(riga).Image = ImageList1.Images.Item(11)
                             Case Is = 8192
-                                Mat4x4Pict_2040(riga).Image = ImageList1.Images.Item(12)
+                                Mat4x4Pict_2048(riga).Image = ImageList1.Images.Item(12)
                         End Select
                     End If
                 Next

@@ -76,7 +76,7 @@ Public Class Form1Tests
                   Assert.Equal(2, Tessere(f))
                   For i = 1 To 16
                       Dim v = f.Matrice4x4((i - 1) \ 4 + 1, (i - 1) Mod 4 + 1)
-                      If v = 2 Then StessaImmagine(f.ImageList1.Images(0), f.Mat4x4Pict_2040(i).Image) Else Assert.Equal(1, v) : Assert.Null(f.Mat4x4Pict_2040(i).Image)
+                      If v = 2 Then StessaImmagine(f.ImageList1.Images(0), f.Mat4x4Pict_2048(i).Image) Else Assert.Equal(1, v) : Assert.Null(f.Mat4x4Pict_2048(i).Image)
                   Next
                   Assert.Equal("Punteggio Record: 77", f.Label1.Text)
               End Sub)
@@ -233,7 +233,7 @@ Public Class Form1Tests
         Gioca(Sub(f)
                   Imposta(f, 1024, 1024, 1, 1, 1, 1, 1, 1, 1, 1, 1, 1, 1, 1, 1, 1)
                   f.But_L.PerformClick()
-                  StessaImmagine(f.ImageList1.Images(10), f.Mat4x4Pict_2040(1).Image)
+                  StessaImmagine(f.ImageList1.Images(10), f.Mat4x4Pict_2048(1).Image)
                   StessaImmagine(f.ImageList1.Images(10), f.PictureBox1.Image)
                   Assert.Equal({0, 4096, 8192}, f.Obiettivi_Punteggio)
               End Sub)
