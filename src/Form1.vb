@@ -71,49 +71,39 @@ Public Class Form1
     Sub CreaSchema4X4Classic2048()
 
         Dim n_riga As Integer
-        Dim Top_Riga As Integer
-        Dim Top As Integer
-        Dim Left_celle As Integer
-        Dim Left As Integer
+        Dim Left_colonna As Integer
+        Dim Lato_cella As Integer
+        Dim Top_riga As Integer
+        Dim n_cella As Integer
         Panel1.Controls.Clear()
         ' Gives indices 0 to 16. Index 0 is never filled, and cells go in 1 to 16 row by row.
         ReDim Mat4x4Pict_2048(16)
-        Top_Riga = 12    ''-
 
-        Left = 0
-        Left_celle = 12
+        n_cella = 0
+        Top_riga = 12
 
-        Top = 84   ''84
+        Lato_cella = 84
         For n_riga = 1 To 4  ''-
-            Top_Riga = 13  'righe
+            Left_colonna = 13
             For n_Colonna = 1 To 4  'Colonne
-                Left = Left + 1
-                Mat4x4Pict_2048(Left) = New PictureBox
-                Mat4x4Pict_2048(Left).AutoSize = False
-                Mat4x4Pict_2048(Left).Font = New System.Drawing.Font("Arial", 12, FontStyle.Bold)
+                n_cella = n_cella + 1
+                Mat4x4Pict_2048(n_cella) = New PictureBox
+                Mat4x4Pict_2048(n_cella).AutoSize = False
+                Mat4x4Pict_2048(n_cella).Font = New System.Drawing.Font("Arial", 12, FontStyle.Bold)
                 ' Cells are 84 px square with a 2 px gap. Columns start at x = 13, 99, 185, 271
                 ' and rows at y = 12, 98, 184, 270, which fits the 369x367 Panel1.
-                Mat4x4Pict_2048(Left).Size = New Size(Top, Top)
-                ' Top_Riga is the x coordinate and Left_celle is the y coordinate.
-                Mat4x4Pict_2048(Left).Location = New Point(Top_Riga, Left_celle)
-                Mat4x4Pict_2048(Left).BackColor = System.Drawing.Color.Bisque
-                Mat4x4Pict_2048(Left).ForeColor = System.Drawing.Color.Maroon
-                Mat4x4Pict_2048(Left).Name = "Cella_" & n_riga.ToString & "-" & n_Colonna.ToString
-                Mat4x4Pict_2048(Left).Text = n_Colonna.ToString
-                Mat4x4Pict_2048(Left).Tag = n_riga.ToString & "-" & n_Colonna.ToString
-                Mat4x4Pict_2048(Left).BackgroundImageLayout = ImageLayout.Center
-                Panel1.Controls.Add(Mat4x4Pict_2048(Left))
-                If Left Mod 3 = 0 Then
-                    Top_Riga = Top_Riga + (Top + 2)
-                Else
-                    Top_Riga = Top_Riga + Top + 2
-                End If
+                Mat4x4Pict_2048(n_cella).Size = New Size(Lato_cella, Lato_cella)
+                Mat4x4Pict_2048(n_cella).Location = New Point(Left_colonna, Top_riga)
+                Mat4x4Pict_2048(n_cella).BackColor = System.Drawing.Color.Bisque
+                Mat4x4Pict_2048(n_cella).ForeColor = System.Drawing.Color.Maroon
+                Mat4x4Pict_2048(n_cella).Name = "Cella_" & n_riga.ToString & "-" & n_Colonna.ToString
+                Mat4x4Pict_2048(n_cella).Text = n_Colonna.ToString
+                Mat4x4Pict_2048(n_cella).Tag = n_riga.ToString & "-" & n_Colonna.ToString
+                Mat4x4Pict_2048(n_cella).BackgroundImageLayout = ImageLayout.Center
+                Panel1.Controls.Add(Mat4x4Pict_2048(n_cella))
+                Left_colonna = Left_colonna + Lato_cella + 2
             Next
-            If n_riga Mod 3 = 0 Then
-                Left_celle = Left_celle + (Top + 2)
-            Else
-                Left_celle = Left_celle + Top + 2
-            End If
+            Top_riga = Top_riga + Lato_cella + 2
         Next
 
     End Sub
