@@ -655,63 +655,61 @@ Public Class Form1
 
     '''''''''''''''''''''''--------            ''''''''''''''''''''''''''''''
     Sub Visualizza_Immagine_Celle2048(ByRef Matr2048(,) As Integer)
-        Dim numero_cella As Integer
-        Dim riga As Integer = 1
-        Dim colonna As Integer
+        Dim valore_cella As Integer
+        Dim n_cella As Integer = 1
         Dim cella_corr, cella_2048 As String
 
 
         ' Each PictureBox, 1 to 16, is matched to its matrix cell through its "row-column" Tag set
         ' in CreaSchema4X4Classic2048.
         Do
-            cella_corr = ""
-            cella_corr = Mat4x4Pict_2048(riga).Tag
+            cella_corr = Mat4x4Pict_2048(n_cella).Tag
             For i = 1 To 4
                 For k = 1 To 4
                     cella_2048 = i & "-" & k
                     If cella_2048 = cella_corr Then
-                        numero_cella = Matr2048(i, k)
+                        valore_cella = Matr2048(i, k)
 
                         ' The image index is log2(value) - 1, so 2 maps to 0 and 2048 maps to 10.
                         ' A value outside 2 to 8192 leaves the old image in place.
-                        Select Case numero_cella
+                        Select Case valore_cella
                             Case Is = 1
 
-                                Mat4x4Pict_2048(riga).Image = Nothing
+                                Mat4x4Pict_2048(n_cella).Image = Nothing
                             Case Is = 2
-                                Mat4x4Pict_2048(riga).Image = ImageList1.Images.Item(0)
+                                Mat4x4Pict_2048(n_cella).Image = ImageList1.Images.Item(0)
                             Case Is = 4
-                                Mat4x4Pict_2048(riga).Image = ImageList1.Images.Item(1)
+                                Mat4x4Pict_2048(n_cella).Image = ImageList1.Images.Item(1)
                             Case Is = 8
-                                Mat4x4Pict_2048(riga).Image = ImageList1.Images.Item(2)
+                                Mat4x4Pict_2048(n_cella).Image = ImageList1.Images.Item(2)
                             Case Is = 16
-                                Mat4x4Pict_2048(riga).Image = ImageList1.Images.Item(3)
+                                Mat4x4Pict_2048(n_cella).Image = ImageList1.Images.Item(3)
                             Case Is = 32
-                                Mat4x4Pict_2048(riga).Image = ImageList1.Images.Item(4)
+                                Mat4x4Pict_2048(n_cella).Image = ImageList1.Images.Item(4)
                             Case Is = 64
-                                Mat4x4Pict_2048(riga).Image = ImageList1.Images.Item(5)
+                                Mat4x4Pict_2048(n_cella).Image = ImageList1.Images.Item(5)
                             Case Is = 128
-                                Mat4x4Pict_2048(riga).Image = ImageList1.Images.Item(6)
+                                Mat4x4Pict_2048(n_cella).Image = ImageList1.Images.Item(6)
                             Case Is = 256
-                                Mat4x4Pict_2048(riga).Image = ImageList1.Images.Item(7)
+                                Mat4x4Pict_2048(n_cella).Image = ImageList1.Images.Item(7)
                             Case Is = 512
-                                Mat4x4Pict_2048(riga).Image = ImageList1.Images.Item(8)
+                                Mat4x4Pict_2048(n_cella).Image = ImageList1.Images.Item(8)
                             Case Is = 1024
-                                Mat4x4Pict_2048(riga).Image = ImageList1.Images.Item(9)
+                                Mat4x4Pict_2048(n_cella).Image = ImageList1.Images.Item(9)
                             Case Is = 2048
-                                Mat4x4Pict_2048(riga).Image = ImageList1.Images.Item(10)
+                                Mat4x4Pict_2048(n_cella).Image = ImageList1.Images.Item(10)
                             Case Is = 4096
-                                Mat4x4Pict_2048(riga).Image = ImageList1.Images.Item(11)
+                                Mat4x4Pict_2048(n_cella).Image = ImageList1.Images.Item(11)
                             Case Is = 8192
-                                Mat4x4Pict_2048(riga).Image = ImageList1.Images.Item(12)
+                                Mat4x4Pict_2048(n_cella).Image = ImageList1.Images.Item(12)
                         End Select
                     End If
                 Next
             Next
 
-            riga = riga + 1
+            n_cella = n_cella + 1
 
-        Loop Until riga > 16
+        Loop Until n_cella > 16
 
         Select Case Max_Potenza_Raggiunta
 
@@ -743,11 +741,9 @@ Public Class Form1
                 PictureBox1.Image = ImageList1.Images.Item(12)
 
         End Select
-        Dim differenza As Integer
-        differenza = Punteggio - CInt(My.Settings.Record)
         ' Once Punteggio passes the stored record, the settings are written and saved again after
         ' every redraw.
-        If differenza > 0 Then
+        If Punteggio > My.Settings.Record Then
             Giocatore = TextBox_Nome.Text
             My.Settings.Record = Punteggio
             My.Settings.Mosse_Rec = mosse
