@@ -35,11 +35,11 @@ Public Class Form1
     Public Mossa_In_Corso As Boolean
 
     Public Obiettivi_Punteggio() As Integer = New Integer(2) {2048, 4096, 8192}  '- Target  al raggiungimento dei quali di solito il gioco termina -'
-    Dim Suono1 As Object = New System.Media.SoundPlayer("C:\Windows\Media\chord.wav")
-    Dim Suono2 As Object = New System.Media.SoundPlayer("C:\Windows\Media\tada.wav")
-    Dim Suono3 As Object = New System.Media.SoundPlayer("C:\Windows\Media\notify.wav")
-    Dim Suono4 As Object = New System.Media.SoundPlayer(My.Resources.win)
-    Dim Suono5 As Object = New System.Media.SoundPlayer(My.Resources.VGOMyMove)
+    Dim Suono_Griglia_Piena As New System.Media.SoundPlayer("C:\Windows\Media\chord.wav")
+    Dim Suono_Record As New System.Media.SoundPlayer("C:\Windows\Media\tada.wav")
+    Dim Suono_Notifica As New System.Media.SoundPlayer("C:\Windows\Media\notify.wav")
+    Dim Suono_Obiettivo As New System.Media.SoundPlayer(My.Resources.win)
+    Dim Suono_Somma As New System.Media.SoundPlayer(My.Resources.VGOMyMove)
 
     Private Sub Form1_2048_Game_Load(sender As Object, e As EventArgs) Handles MyBase.Load
 
@@ -285,17 +285,17 @@ Public Class Form1
         ' An entry set to 0 marks a target as already celebrated. Azzera does not restore these
         ' entries, so each sound plays at most once per run.
         If Max_Potenza_Raggiunta = 2048 And Obiettivi_Punteggio(0) = 2048 Then
-            Suono4.play()
+            Suono_Obiettivo.Play()
             Obiettivi_Punteggio(0) = 0
         End If
 
         If Max_Potenza_Raggiunta = 4096 And Obiettivi_Punteggio(1) = 4096 Then
-            Suono4.play()
+            Suono_Obiettivo.Play()
             Obiettivi_Punteggio(1) = 0
         End If
 
         If Max_Potenza_Raggiunta = 8192 And Obiettivi_Punteggio(2) = 8192 Then
-            Suono4.play()
+            Suono_Obiettivo.Play()
             Obiettivi_Punteggio(2) = 0
         End If
         Application.DoEvents()
@@ -333,7 +333,7 @@ Public Class Form1
                             Matr2048(riga - 1, Colonna) = 1
                             Punteggio = Punteggio + Matr2048(riga, Colonna)
                             Scambio_ok = True
-                            Suono5.play()
+                            Suono_Somma.Play()
                             Application.DoEvents()
                             Verifica_Ultima_Potenza(Matr2048(riga, Colonna))
                         End If
@@ -400,7 +400,7 @@ Public Class Form1
                             Matr2048(riga + 1, Colonna) = 1
                             Punteggio = Punteggio + Matr2048(riga, Colonna)
                             Scambio_ok = True
-                            Suono5.play()
+                            Suono_Somma.Play()
                             Application.DoEvents()
                             Verifica_Ultima_Potenza(Matr2048(riga, Colonna))
                         End If
@@ -465,7 +465,7 @@ Public Class Form1
                             Matr2048(riga, Colonna + 1) = 1
                             Punteggio = Punteggio + Matr2048(riga, Colonna)
                             Scambio_ok = True
-                            Suono5.play()
+                            Suono_Somma.Play()
                             Application.DoEvents()
                             Verifica_Ultima_Potenza(Matr2048(riga, Colonna))
                         End If
@@ -529,7 +529,7 @@ Public Class Form1
                             Matr2048(riga, Colonna - 1) = 1
                             Punteggio = Punteggio + Matr2048(riga, Colonna)
                             Scambio_ok = True
-                            Suono5.play()
+                            Suono_Somma.Play()
                             Application.DoEvents()
                             Verifica_Ultima_Potenza(Matr2048(riga, Colonna))
                         End If
@@ -623,7 +623,7 @@ Public Class Form1
         ' With no empty cell, no tile is added and the board is left as it is.
         If casella_libera = False Then
             Threading.Thread.Sleep(100)
-            Suono1.play()
+            Suono_Griglia_Piena.Play()
             Application.DoEvents()
             MsgBox(" Non ci sono coppie possibili, Cambia pulsante o Ritenta ")
             Return
@@ -759,7 +759,7 @@ Public Class Form1
             If Not Nuovo_Record Then
                 Nuovo_Record = True
 
-                Suono2.play()
+                Suono_Record.Play()
 
                 Label1.ForeColor = Color.Red
                 Application.DoEvents()
