@@ -1,12 +1,10 @@
-Imports System.Reflection
-
 ''' <summary>
-''' One test a job of the game, run on Form1's default instance as the program shows it, with
+''' Tests of what a player does, run on Form1's default instance as the program shows it, with
 ''' HOME in a temporary folder (My.Settings) and the working folder of stubs/run (the sounds).
 ''' </summary>
 Public Class Form1Tests
 
-    ' Shows Form1 as the program does (its Load makes the board), runs the job, then disposes it.
+    ' Shows Form1 as the program does (its Load makes the board), runs the test, then disposes it.
     Private Sub Gioca(azione As Action(Of Form1))
         Dim f = Gioco.Forms.Form1
         f.Show()
